@@ -21,10 +21,10 @@ Partial Public Class FormMain
         Dim idTipoDoc As tpDocumento
         ' Name is the qualified name, prefix included. A root such as "nfe:NFe" still ends
         ' with "NFe" here, but it matches none of the exact comparisons below, so it falls to
-        ' the unknown branch. Anything not ending in "NFe" or "StatServ" is treated as CTe,
+        ' the unknown branch. Anything not ending in "NFe" or "StatServ", nor "nfeProc", is treated as CTe,
         ' including unknown roots. For example, "consStatServCte" ends in "Cte", so it is CTe,
         ' while "retConsStatServ" is NFe.
-        If doc.DocumentElement.Name.EndsWith("NFe") Or doc.DocumentElement.Name.EndsWith("StatServ") Then
+        If doc.DocumentElement.Name.EndsWith("NFe") Or doc.DocumentElement.Name.EndsWith("StatServ") Or doc.DocumentElement.Name = "nfeProc" Then
             idTipoDoc = tpDocumento.NFe
         Else
             idTipoDoc = tpDocumento.CTe
@@ -55,8 +55,8 @@ Partial Public Class FormMain
         '   consStatServCte
         '71-) retConsStatServ: Resposta do Pedido da Consulta do Status do Serviço SEFAZ NFe
 
-        '8-) procNFe: Distribuição da NF-e processada
-        '   procCTe: Distribuição da CT-e processada
+        '8-) nfeProc: Distribuição da NF-e processada
+        '   cteProc: Distribuição da CT-e processada
 
         ' * validar Schema
         '   validar assinatura digital
@@ -412,7 +412,7 @@ Partial Public Class FormMain
             txtLog.Text &= X.MsgCadeiaCert & vbNewLine
             txtLog.Text &= X.Msg & vbNewLine
 
-        ElseIf doc.DocumentElement.Name = "procNFe" Or doc.DocumentElement.Name = "procCTe" Then
+        ElseIf doc.DocumentElement.Name = "nfeProc" Or doc.DocumentElement.Name = "cteProc" Then
 
             Dim msgSchema As String = ""
             Dim nFat As String = ""

@@ -114,8 +114,9 @@ Public Class ValidadorXmlSchema
         xmlVR = New XmlValidatingReader(xmlTR)
         xmlVR.ValidationType = ValidationType.Schema
         ' The document can pull in no external resources; the schema itself is loaded from
-        ' schemaUri below.
-        xmlVR.XmlResolver = Nothing
+        ' schemaUri below. Set on the text reader: under Mono a validating reader without a
+        ' resolver finds no schema information at all.
+        xmlTR.XmlResolver = Nothing
 
         Try
 

@@ -64,6 +64,16 @@ Public Module Auxiliar
         Return New TelreLin.FormMain()
     End Function
 
+    ''' <summary>Signs files of dados/ through the sign job; returns the output folder.</summary>
+    Public Function Assina(ParamArray arquivos() As String) As String
+        Dim saida As String = Pasta()
+        Using f As TelreLin.FormMain = Principal(Pasta(arquivos), saida, SujeitoLeaf), r As New Respostas()
+            Marca(Lista(f, "ListViewDE"), arquivos)
+            Chama(f, "RotinaAssinar")
+        End Using
+        Return saida
+    End Function
+
     Private Const Todos As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
 
     ''' <summary>A private field or property of obj.</summary>
