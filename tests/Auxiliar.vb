@@ -136,7 +136,8 @@ Public Class Respostas
                     Mensagens.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f)))
                     Clica("OK")(f)
                 ElseIf Fila.Count > 0 Then
-                    Fila.Dequeue()(f)
+                    ' Run after this tick, so that the timer also answers the windows the answer opens.
+                    f.BeginInvoke(Fila.Dequeue(), f)
                 Else
                     f.Close()
                 End If
@@ -154,6 +155,16 @@ Public Class Respostas
                            Exit Sub
                        End If
                    Next
+               End Sub
+    End Function
+
+    ''' <summary>An answer to FormCert: selects the row of the certificate named cn and presses OK.</summary>
+    Public Shared Function Escolhe(ByVal cn As String) As Action(Of Form)
+        Return Sub(f As Form)
+                   For Each item As ListViewItem In CType(Membro(f, "lvCert"), ListView).Items
+                       item.Selected = item.Text.StartsWith("CN=" & cn & ",")
+                   Next
+                   Clica("OK")(f)
                End Sub
     End Function
 
