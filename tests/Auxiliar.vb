@@ -58,9 +58,9 @@ Public Module Auxiliar
     End Sub
 
     ''' <summary>A FormMain started on input, output and the sample schemas.</summary>
-    Public Function Principal(ByVal entrada As String, ByVal saida As String, Optional ByVal certificado As String = "") As TelreLin.FormMain
+    Public Function Principal(ByVal entrada As String, ByVal saida As String, Optional ByVal certificado As String = "", Optional ByVal schema As String = Nothing) As TelreLin.FormMain
         Prepara()
-        Registro(entrada, saida, Path.Combine(Dados, "schema"), certificado)
+        Registro(entrada, saida, If(schema, Path.Combine(Dados, "schema")), certificado)
         Return New TelreLin.FormMain()
     End Function
 
