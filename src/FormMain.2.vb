@@ -53,7 +53,7 @@ Partial Public Class FormMain
             Else
                 ' The folder next to the executable is used only when the stored value is empty,
                 ' not when it points to a folder that no longer exists.
-                If Reg.GetValue("DirEntrada").ToString.Trim = "" And IO.Directory.Exists(PathApp & "NFe a Assinar") Then
+                If Reg.GetValue("DirEntrada").ToString.Trim = "" And IO.Directory.Exists(PathApp & "DFe a Assinar") Then
                     DirEntrada = PathApp & "DFe a Assinar"
                     LblDEtxt.Text = DirEntrada
                 End If
@@ -62,7 +62,7 @@ Partial Public Class FormMain
                 DirSaida = CStr(Reg.GetValue("DirSaida").ToString.Trim)
                 LblDSTxt.Text = DirSaida
             Else
-                If Reg.GetValue("DirSaida").ToString.Trim = "" And IO.Directory.Exists(PathApp & "NFe Assinada") Then
+                If Reg.GetValue("DirSaida").ToString.Trim = "" And IO.Directory.Exists(PathApp & "DFe Assinado") Then
                     DirSaida = PathApp & "DFe Assinado"
                     LblDSTxt.Text = DirSaida
                 End If
