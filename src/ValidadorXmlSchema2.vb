@@ -4,8 +4,8 @@ Imports System.Xml.Schema
 Namespace Xml
 
     ''' <summary>
-    ''' Validates an XmlDocument against a compiled schema set. XmlValid and ListaMsg reflect the
-    ''' last call only; with AtivaListaMsg every message of that call is kept in ListaMsg.
+    ''' Validates an XmlDocument against a compiled schema set. ListaMsg reflects the last call
+    ''' only; with AtivaListaMsg every message of that call is kept in ListaMsg.
     ''' </summary>
     Public Class ValidadorXmlSchema2
 
@@ -26,12 +26,6 @@ Namespace Xml
         ReadOnly Property ListaMsg() As List(Of String)
             Get
                 Return lListaMsg
-            End Get
-        End Property
-
-        ReadOnly Property XmlValid() As Boolean
-            Get
-                Return bXmlValid
             End Get
         End Property
 
