@@ -254,7 +254,7 @@ Partial Public Class FormMain
             ' schema file checked above.
             docEnvLot.LoadXml("<?xml version=""1.0"" encoding=""UTF-8""?><enviNFe xmlns=""http://www.portalfiscal.inf.br/nfe"" xmlns:ds=""http://www.w3.org/2000/09/xmldsig#"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xsi:schemaLocation=""http://www.portalfiscal.inf.br/nfe enviNFe_v" & VERSAOCONFIRMADA & ".xsd"" versao=""" & VERSAOCONFIRMADA & """><idLote>" & NumLote & "</idLote></enviNFe>")
         Else
-            docEnvLot.LoadXml("<?xml version=""1.0"" encoding=""UTF-8""?><enviCTe xmlns=""http://www.portalfiscal.inf.br/cte"" xmlns:ds=""http://www.w3.org/2000/09/xmldsig#"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xsi:schemaLocation=""http://www.portalfiscal.inf.br/nfe enviCTe_v" & VERSAOCONFIRMADA & ".xsd"" versao=""" & VERSAOCONFIRMADA & """><idLote>" & NumLote & "</idLote></enviCTe>")
+            docEnvLot.LoadXml("<?xml version=""1.0"" encoding=""UTF-8""?><enviCTe xmlns=""http://www.portalfiscal.inf.br/cte"" xmlns:ds=""http://www.w3.org/2000/09/xmldsig#"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xsi:schemaLocation=""http://www.portalfiscal.inf.br/cte enviCTe_v" & VERSAOCONFIRMADA & ".xsd"" versao=""" & VERSAOCONFIRMADA & """><idLote>" & NumLote & "</idLote></enviCTe>")
         End If
         ' nodeTPAmb(0) is the batch root. Each document is appended to it after idLote, in
         ' list order.

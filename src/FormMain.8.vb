@@ -365,8 +365,8 @@ Partial Public Class FormMain
                     Dim nodes As XmlNodeList = xmlDoc.DocumentElement.GetElementsByTagName("Signature", "http://www.w3.org/2000/09/xmldsig#")
                     If nodes.Count > 0 Then
                         Dim node As XmlNode
-                        For Each node In nodes
-                            xmlDoc.DocumentElement.RemoveChild(node)
+                        For Each node In nodes.Cast(Of XmlNode).ToList()
+                            node.ParentNode.RemoveChild(node)
                         Next
                     End If
 
@@ -375,9 +375,9 @@ Partial Public Class FormMain
                     Dim rNode As XmlNode
                     ' This XPath matches only an attribute spelled exactly "Id", unlike the
                     ' case-insensitive checks in the other branches. With exactly one match, the
-                    ' signature references that element and goes under its parent. With zero or
-                    ' several matches, the reference stays empty and the signature goes under the
-                    ' root.
+                    ' signature references that element and goes under its parent, or under it when
+                    ' it is the root. With zero or several matches, the reference stays empty and the
+                    ' signature goes under the root.
                     Dim nList As XmlNodeList = xmlDoc.SelectNodes("//*[@Id]")
                     If nList.Count = 1 Then
                         Dim iParam As Integer
@@ -403,7 +403,7 @@ Partial Public Class FormMain
                     fragmento = xmlDoc.CreateDocumentFragment
                     fragmento.InnerXml = elementAssinado.OuterXml
                     If nList.Count = 1 Then
-                        If Not IsNothing(rNode.ParentNode) Then
+                        If Not rNode Is xmlDoc.DocumentElement Then
                             rNode.ParentNode.AppendChild(fragmento)
                         Else
                             rNode.AppendChild(fragmento)

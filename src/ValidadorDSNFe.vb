@@ -114,6 +114,7 @@ Public Class ValidadorDSNFe
         Dim signature As XmlNodeList
 
         signature = ElementoNFe.GetElementsByTagName("Signature", "http://www.w3.org/2000/09/xmldsig#")
+        bNFEValida = False
 
 
         ' An omitted date arrives as DateTime.MinValue, which equals Nothing, so the certificate
@@ -369,6 +370,7 @@ Public Class ValidadorDSNFe
                 If signedxml1.CheckSignature(cert, True) Then
                     iErro = 0
                     iMotivoRejeicao = 0
+                    bNFEValida = True
                     sMsg.Append("Assinatura VÁLIDA")
                     Return True
                 Else

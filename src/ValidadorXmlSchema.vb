@@ -143,6 +143,7 @@ Public Class ValidadorXmlSchema
             Return bXmlValid
 
         Catch ex As Exception
+            bXmlValid = False
             Msg = ex.Message
             Return False
         Finally

@@ -25,6 +25,27 @@ Public Class AssinaturaTeste
         Assert.Equal("#" & doc.GetElementsByTagName("infNFe", "http://www.portalfiscal.inf.br/nfe")(0).Attributes("Id").Value, assinatura.SignedInfo.References(0).Uri)
     End Sub
 
+    ''' <summary>
+    ''' A message of a type the sign job does not list, whose only Id is on its root: the signature
+    ''' goes under the root, and signing the signed file again replaces it.
+    ''' </summary>
+    <Fact>
+    Public Sub AssinarTipoNaoListadoComIdNaRaizEAssinarDeNovo()
+        Dim entrada As String = Pasta()
+        File.WriteAllText(Path.Combine(entrada, "cons.xml"), File.ReadAllText(Path.Combine(Dados, "consStatServ.xml")).Replace("versao=", "Id=""ID1"" versao="))
+        Dim assinado As String = Path.Combine(Assina(Path.Combine(entrada, "cons.xml")), "cons_sign.xml")
+        Dim reassinado As String = Path.Combine(Assina(assinado), "cons_sign_sign.xml")
+
+        Dim doc As New XmlDocument With {.PreserveWhitespace = True}
+        doc.Load(reassinado)
+        Dim assinaturas As XmlNodeList = doc.DocumentElement.GetElementsByTagName("Signature", SignedXml.XmlDsigNamespaceUrl)
+        Assert.Equal(1, assinaturas.Count)
+        Dim assinatura As New SignedXml(doc)
+        assinatura.LoadXml(CType(assinaturas(0), XmlElement))
+        Assert.True(assinatura.CheckSignature())
+        Assert.Equal("#ID1", assinatura.SignedInfo.References(0).Uri)
+    End Sub
+
     ''' <summary>ValidaSCHEMAandSIG on a file: its result (True is an error) and the log.</summary>
     Private Function Valida(ByVal arquivo As String, ByVal obrigaAssinatura As Boolean, Optional ByVal altera As Func(Of String, String) = Nothing) As Tuple(Of Boolean, String)
         Dim doc As New XmlDocument With {.PreserveWhitespace = True}

@@ -64,11 +64,11 @@ Public Module Auxiliar
         Return New TelreLin.FormMain()
     End Function
 
-    ''' <summary>Signs files of dados/ through the sign job; returns the output folder.</summary>
+    ''' <summary>Signs files of dados/ (or at a full path) through the sign job; returns the output folder.</summary>
     Public Function Assina(ParamArray arquivos() As String) As String
         Dim saida As String = Pasta()
         Using f As TelreLin.FormMain = Principal(Pasta(arquivos), saida, SujeitoLeaf), r As New Respostas()
-            Marca(Lista(f, "ListViewDE"), arquivos)
+            Marca(Lista(f, "ListViewDE"), arquivos.Select(AddressOf Path.GetFileName).ToArray())
             Chama(f, "RotinaAssinar")
         End Using
         Return saida

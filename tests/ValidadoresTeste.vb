@@ -31,6 +31,14 @@ Public Class ValidadoresTeste
         End Using
     End Sub
 
+    ''' <summary>ValidadorXmlSchema by schema path: text that is no XML fails, and XmlValid says so.</summary>
+    <Fact>
+    Public Sub SchemaPorCaminhoRecusaXmlMalFormado()
+        Dim validador As New TelreLin.ValidadorXmlSchema()
+        Assert.False(validador.ValidXmlString("<NFe xmlns=""http://www.portalfiscal.inf.br/nfe"">", "http://www.portalfiscal.inf.br/nfe", Path.Combine(Dados, "schema", "nfe_v4.00.xsd")))
+        Assert.False(validador.XmlValid)
+    End Sub
+
     ''' <summary>
     ''' ValidadorDSNFe stops at the first rule a signed NF-e breaks, with its own codes.
     ''' </summary>
@@ -65,6 +73,7 @@ Public Class ValidadoresTeste
         Dim validador As New TelreLin.ValidadorDSNFe()
         Assert.False(validador.VerificaAssinaturaDigital(doc.DocumentElement))
         Assert.Equal(erro & "/" & motivo, validador.Erro & "/" & validador.MotivoRejeicao)
+        Assert.False(validador.NFEValida)
     End Sub
 
 End Class
