@@ -21,17 +21,17 @@ Public Class FormCert
 
         Dim certificateCollection As X509Certificate2Collection = certStore.Certificates
         Dim loadCertificate As X509Certificate2
-        Dim la As ListViewItem
+        Dim item As ListViewItem
         For Each loadCertificate In certificateCollection
 
-            la = New ListViewItem
-            la.Text = loadCertificate.Subject
-            la.SubItems.Add(loadCertificate.Issuer)
+            item = New ListViewItem
+            item.Text = loadCertificate.Subject
+            item.SubItems.Add(loadCertificate.Issuer)
             ' Formatted with the current culture's date settings.
-            la.SubItems.Add(loadCertificate.NotAfter.ToString)
-            la.SubItems.Add(loadCertificate.SerialNumber)
+            item.SubItems.Add(loadCertificate.NotAfter.ToString)
+            item.SubItems.Add(loadCertificate.SerialNumber)
 
-            lvCert.Items.Add(la)
+            lvCert.Items.Add(item)
 
         Next
 

@@ -196,18 +196,18 @@ Partial Public Class FormMain
                     ' A batch root such as enviNFe holds several documents. Each inf element is
                     ' signed on its own, and its signature goes into its own parent.
                     For Each x In xNodes
-                        Dim stringReader As XmlDocument
+                        Dim docCopia As XmlDocument
                         Dim elementAssinado As XmlElement
 
 
                         'Inclui a Assinatura Digital XML
-                        stringReader = New XmlDocument
-                        stringReader.PreserveWhitespace = True
+                        docCopia = New XmlDocument
+                        docCopia.PreserveWhitespace = True
                         ' Signs a detached copy of the parent element, so the signing routine
                         ' never works on xmlDoc itself. The source was loaded without whitespace,
                         ' and PreserveWhitespace on the copy keeps that exact text, so the signed
                         ' content matches what gets written.
-                        stringReader.LoadXml(x.ParentNode.OuterXml)
+                        docCopia.LoadXml(x.ParentNode.OuterXml)
 
 
                         ' Only the first Signature under the parent is removed, so re-signing a
@@ -235,7 +235,7 @@ Partial Public Class FormMain
                         End If
 
                         'Chamada para a rotina de Assinatura
-                        elementAssinado = EfetuaAssinaturaDigital(stringReader.DocumentElement, strReferencia)
+                        elementAssinado = EfetuaAssinaturaDigital(docCopia.DocumentElement, strReferencia)
 
                         Dim fragmento As XmlDocumentFragment
                         fragmento = xmlDoc.CreateDocumentFragment

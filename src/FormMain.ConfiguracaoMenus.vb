@@ -57,7 +57,7 @@ Partial Public Class FormMain
             End If
 
             Dim extension As X509Extension
-            Dim ehEntidadeFinal As Boolean = False
+            Dim ehCertAC As Boolean = False
             Dim ehValidoParaAssinatura As Boolean = False
             Dim ehValidoParaCRLs As Boolean = False
             Dim ehValidoParaCNPJs As Boolean = False
@@ -68,12 +68,12 @@ Partial Public Class FormMain
             For Each extension In Certificado.Extensions
 
                 ' A basic constraints extension that marks the certificate as a certificate
-                ' authority sets ehEntidadeFinal to True, and that True is what the check after
+                ' authority sets ehCertAC to True, and that True is what the check after
                 ' the loop rejects.
                 If extension.Oid.Value = "2.5.29.19" Then
-                    Dim enhanceKeyUsage As X509BasicConstraintsExtension = CType(extension, X509BasicConstraintsExtension)
-                    If enhanceKeyUsage.CertificateAuthority = True Then
-                        ehEntidadeFinal = True
+                    Dim basicConstraints As X509BasicConstraintsExtension = CType(extension, X509BasicConstraintsExtension)
+                    If basicConstraints.CertificateAuthority = True Then
+                        ehCertAC = True
                     End If
                 End If
 
@@ -117,7 +117,7 @@ Partial Public Class FormMain
                 End If
             Next extension
 
-            If ehEntidadeFinal = True Then
+            If ehCertAC = True Then
                 LblCertTxt.Text = "Não Configurado"
                 txtLog.Text = txtLog.Text & "ERRO: '" & Certificado.Subject & "' não é um certificado de Entidade Final." & vbCrLf
                 MessageBox.Show("'" & Certificado.Subject & "' não é um certificado de Entidade Final.", "Erro", MessageBoxButtons.OK, MessageBoxIcon.Error)

@@ -85,10 +85,10 @@ Partial Public Class FormMain
                         Return
                     End If
                     'Verifica se o arquivo é uma NFE válida
-                    Dim strErros1 As String = ""
-                    If Not ValidaSCHEMANFe(docAtual, False, strErros1) Then
-                        MessageBox.Show(iCheckDS.Text & vbCrLf & "Arquivo não é NF-e válida. Erro na validação do SCHEMA: " & strErros1, "Erro", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                        txtLog.Text &= "ERRO: " & iCheckDS.Text & vbCrLf & "Arquivo não é NF-e válida. Erro na validação do SCHEMA: " & strErros1 & vbCrLf
+                    Dim strErros As String = ""
+                    If Not ValidaSCHEMANFe(docAtual, False, strErros) Then
+                        MessageBox.Show(iCheckDS.Text & vbCrLf & "Arquivo não é NF-e válida. Erro na validação do SCHEMA: " & strErros, "Erro", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        txtLog.Text &= "ERRO: " & iCheckDS.Text & vbCrLf & "Arquivo não é NF-e válida. Erro na validação do SCHEMA: " & strErros & vbCrLf
                         iCheckDS.Checked = False
                         Return
                     End If
@@ -256,13 +256,13 @@ Partial Public Class FormMain
         Else
             docEnvLot.LoadXml("<?xml version=""1.0"" encoding=""UTF-8""?><enviCTe xmlns=""http://www.portalfiscal.inf.br/cte"" xmlns:ds=""http://www.w3.org/2000/09/xmldsig#"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xsi:schemaLocation=""http://www.portalfiscal.inf.br/cte enviCTe_v" & VERSAOCONFIRMADA & ".xsd"" versao=""" & VERSAOCONFIRMADA & """><idLote>" & NumLote & "</idLote></enviCTe>")
         End If
-        ' nodeTPAmb(0) is the batch root. Each document is appended to it after idLote, in
+        ' nodeLote(0) is the batch root. Each document is appended to it after idLote, in
         ' list order.
-        Dim nodeTPAmb As XmlNodeList
+        Dim nodeLote As XmlNodeList
         If TIPODOCUMENTOS = tpDocumento.NFe Then
-            nodeTPAmb = docEnvLot.GetElementsByTagName("enviNFe")
+            nodeLote = docEnvLot.GetElementsByTagName("enviNFe")
         Else
-            nodeTPAmb = docEnvLot.GetElementsByTagName("enviCTe")
+            nodeLote = docEnvLot.GetElementsByTagName("enviCTe")
         End If
 
         ' Records every document used and the batch file, each with the folder it belongs to.
@@ -287,7 +287,7 @@ Partial Public Class FormMain
                         NodeInt = docAtual.GetElementsByTagName("CTe", "http://www.portalfiscal.inf.br/cte")
                     End If
                     'Adiciona o node de Interesse ao documento do lote
-                    nodeTPAmb(0).AppendChild(docEnvLot.ImportNode(NodeInt(0), True))
+                    nodeLote(0).AppendChild(docEnvLot.ImportNode(NodeInt(0), True))
                     'Inclui registro na tabela
                     Dim RW As DataRow = TabelaOP.NewRow
                     RW("arquivo") = iCheck.Text
@@ -330,7 +330,7 @@ Partial Public Class FormMain
                         NodeInt = docAtual.GetElementsByTagName("CTe", "http://www.portalfiscal.inf.br/cte")
                     End If
                     'Adiciona o node de Interesse ao documento do lote
-                    nodeTPAmb(0).AppendChild(docEnvLot.ImportNode(NodeInt(0), True))
+                    nodeLote(0).AppendChild(docEnvLot.ImportNode(NodeInt(0), True))
                     'Inclui registro na tabela
                     Dim RW As DataRow = TabelaOP.NewRow
                     RW("arquivo") = iCheck.Text

@@ -20,11 +20,11 @@ Partial Public Class FormMain
             Select Case arg.Split("="c)(0).ToLower
                 Case "/u"
                     Dim MsiFile As String = arg.Split("="c)(1)
-                    Dim MSIEXEC As String = System.Environment.GetFolderPath(System.Environment.SpecialFolder.System)
+                    Dim DirSistema As String = System.Environment.GetFolderPath(System.Environment.SpecialFolder.System)
                     ' Quotes are stripped and then added back around the whole path, so a path
                     ' with spaces reaches msiexec as a single argument.
-                    Dim LstArq As New ProcessStartInfo(MSIEXEC & "\msiexec.exe", "/i """ & MsiFile.Replace("""", "") & """")
-                    System.Diagnostics.Process.Start(LstArq)
+                    Dim InfoMsiexec As New ProcessStartInfo(DirSistema & "\msiexec.exe", "/i """ & MsiFile.Replace("""", "") & """")
+                    System.Diagnostics.Process.Start(InfoMsiexec)
                     Me.Close()
                     System.Windows.Forms.Application.Exit()
                     End 'forca o fim TOTAL da execucao desta aplicacao

@@ -39,7 +39,7 @@ Partial Public Class FormMain
             Dim list As XmlNodeList
             Dim Validador As TelreLin.Xml.ValidadorXmlSchema2 '13/06/2012
             Dim schemas As New XmlSchemaSet
-            Dim tmpBln As Boolean
+            Dim erro As Boolean
             Dim i As Integer
 
             ' Only infNFe in the nfe namespace counts; the same element name in another namespace
@@ -81,15 +81,15 @@ Partial Public Class FormMain
             '===========
 
             If Not Validador.ValidXml(doc, "http://www.portalfiscal.inf.br/nfe", schemas) Then
-                ' tmpBln ends True only when the failure must be reported. If it stays False,
+                ' erro ends True only when the failure must be reported. If it stays False,
                 ' every message was about Signature and the document passes.
-                tmpBln = False
+                erro = False
 
                 '13/06/2012
                 If Validador.ListaMsg.Count > 1 Then
                     ' With two or more messages the result is always False, even when each one
                     ' mentions Signature; the filter only leaves those lines out of the text.
-                    tmpBln = True
+                    erro = True
 
                     txtMsg = "Erros encontrados:" & vbNewLine
 
@@ -110,14 +110,14 @@ Partial Public Class FormMain
                 ' document passes as OK. Contains is case sensitive and matches the word anywhere
                 ' in the message.
                 If Not Validador.ListaMsg(0).ToString.Contains("Signature") Then
-                        tmpBln = True
+                        erro = True
                         txtMsg = Validador.ListaMsg(0).ToString
                     End If
                 End If
                 '=====================================
 
                 schemas = Nothing
-                If tmpBln Then Return False
+                If erro Then Return False
                 ' Reached only when the single message mentioned Signature.
                 txtMsg = "OK"
                 Return True
@@ -145,7 +145,7 @@ Partial Public Class FormMain
             Dim list As XmlNodeList
             Dim Validador As TelreLin.Xml.ValidadorXmlSchema2
             Dim schemas As New XmlSchemaSet
-            Dim tmpBln As Boolean
+            Dim erro As Boolean
             Dim i As Integer
 
             ' Only the first infCte in the cte namespace supplies the version.
@@ -177,12 +177,12 @@ Partial Public Class FormMain
             Validador.AtivaListaMsg = True
 
             If Not Validador.ValidXml(doc, "http://www.portalfiscal.inf.br/cte", schemas) Then
-                tmpBln = False
+                erro = False
 
                 ' As in ValidaSCHEMANFe, two or more messages always give False, even when all of
                 ' them mention Signature.
                 If Validador.ListaMsg.Count > 1 Then
-                    tmpBln = True
+                    erro = True
 
                     txtMsg = "Erros encontrados:" & vbNewLine
 
@@ -195,13 +195,13 @@ Partial Public Class FormMain
                 Else
                     ' A single message containing Signature lets the document pass as OK.
                     If Not Validador.ListaMsg(0).ToString.Contains("Signature") Then
-                        tmpBln = True
+                        erro = True
                         txtMsg = Validador.ListaMsg(0).ToString
                     End If
                 End If
 
                 schemas = Nothing
-                If tmpBln Then Return False
+                If erro Then Return False
                 txtMsg = "OK"
                 Return True
             Else
@@ -389,7 +389,7 @@ Partial Public Class FormMain
             Dim versao As String
             Dim Validador As TelreLin.Xml.ValidadorXmlSchema2
             Dim schemas As XmlSchemaSet
-            Dim tmpBln As Boolean
+            Dim erro As Boolean
             Dim i As Integer
 
             '13/06/2012
@@ -421,7 +421,7 @@ Partial Public Class FormMain
             Validador.AtivaListaMsg = True
 
             If Not Validador.ValidXml(doc, "http://www.portalfiscal.inf.br/nfe", schemas) Then
-                tmpBln = False
+                erro = False
                 ' Unlike ValidaSCHEMANFe, every message is tested here whatever the count, so a
                 ' failure made only of Signature messages passes as OK.
                 For i = 1 To Validador.ListaMsg.Count
@@ -430,7 +430,7 @@ Partial Public Class FormMain
                     'vou alterar para que sejam ignorados erro de mensagem de signature existente
                     '==========================
                     If Not Validador.ListaMsg(i - 1).ToString.Contains("Signature") Then
-                        tmpBln = True
+                        erro = True
                         ' Lines are appended to the txtMsg passed in, not to a fresh string, and
                         ' no header line is added.
                         txtMsg = txtMsg & "    " & Validador.ListaMsg(i - 1).ToString & vbNewLine & vbNewLine
@@ -440,7 +440,7 @@ Partial Public Class FormMain
                 schemas = Nothing
 
                 ' False as soon as one message did not mention Signature.
-                If tmpBln Then Return False
+                If erro Then Return False
 
                 txtMsg = "OK"
                 Return True
@@ -468,7 +468,7 @@ Partial Public Class FormMain
             Dim versao As String
             Dim Validador As TelreLin.Xml.ValidadorXmlSchema2
             Dim schemas As XmlSchemaSet
-            Dim tmpBln As Boolean
+            Dim erro As Boolean
             Dim i As Integer
 
             '13/06/2012
@@ -501,7 +501,7 @@ Partial Public Class FormMain
             Validador.AtivaListaMsg = True
 
             If Not Validador.ValidXml(doc, "http://www.portalfiscal.inf.br/cte", schemas) Then
-                tmpBln = False
+                erro = False
                 ' Every message is tested, so only Signature messages still mean OK.
                 For i = 1 To Validador.ListaMsg.Count
                     'no SCHEMA tem regra que não permite ter assinatura mas o gerador do sistema
@@ -509,7 +509,7 @@ Partial Public Class FormMain
                     'vou alterar para que sejam ignorados erro de mensagem de signature existente
                     '==========================
                     If Not Validador.ListaMsg(i - 1).ToString.Contains("Signature") Then
-                        tmpBln = True
+                        erro = True
                         ' Lines are appended to the incoming txtMsg.
                         txtMsg = txtMsg & "    " & Validador.ListaMsg(i - 1).ToString & vbNewLine & vbNewLine
                     End If
@@ -517,7 +517,7 @@ Partial Public Class FormMain
 
                 schemas = Nothing
 
-                If tmpBln Then Return False
+                If erro Then Return False
 
                 txtMsg = "OK"
                 Return True

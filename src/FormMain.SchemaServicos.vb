@@ -55,11 +55,11 @@ Partial Public Class FormMain
             valida.AtivaListaMsg = True
 
             If Not valida.ValidXml(doc, "http://www.portalfiscal.inf.br/nfe", SchemaS) Then
-                Dim res As Boolean = False
+                Dim erro As Boolean = False
                 ' With more than one message, each is listed indented with a blank line after it,
                 ' skipping those that mention Signature. This branch always returns False.
                 If valida.ListaMsg.Count > 1 Then
-                    res = True
+                    erro = True
                     txtMsg = "Erros encontrados:" & vbCrLf
                     ' i runs from 1 to Count and the index is i - 1, so entries 0 to Count - 1 are
                     ' read.
@@ -74,12 +74,12 @@ Partial Public Class FormMain
                     ' A single message that mentions Signature counts as a pass, and txtMsg
                     ' becomes "OK".
                     If Not valida.ListaMsg.Item(0).ToString.Contains("Signature") Then
-                        res = True
+                        erro = True
                         txtMsg = valida.ListaMsg(0).ToString
                     End If
                 End If
                 SchemaS = Nothing
-                If res Then
+                If erro Then
                     Return False
                 Else
                     txtMsg = "OK"
@@ -130,9 +130,9 @@ Partial Public Class FormMain
             valida.AtivaListaMsg = True
 
             If Not valida.ValidXml(doc, "http://www.portalfiscal.inf.br/cte", SchemaS) Then
-                Dim res As Boolean = False
+                Dim erro As Boolean = False
                 If valida.ListaMsg.Count > 1 Then
-                    res = True
+                    erro = True
                     txtMsg = "Erros encontrados:" & vbCrLf
                     For i = 1 To valida.ListaMsg.Count
                         ' Case-sensitive match, as in the NFe variant.
@@ -142,12 +142,12 @@ Partial Public Class FormMain
                     Next
                 Else
                     If Not valida.ListaMsg.Item(0).ToString.Contains("Signature") Then
-                        res = True
+                        erro = True
                         txtMsg = valida.ListaMsg(0).ToString
                     End If
                 End If
                 SchemaS = Nothing
-                If res Then
+                If erro Then
                     Return False
                 Else
                     txtMsg = "OK"
@@ -274,11 +274,11 @@ Partial Public Class FormMain
             valida.AtivaListaMsg = True
 
             If Not valida.ValidXml(doc, "http://www.portalfiscal.inf.br/nfe", SchemaS) Then
-                Dim res As Boolean = False
+                Dim erro As Boolean = False
                 ' More than one message always gives False. Only the Signature entries are kept
                 ' out of the text.
                 If valida.ListaMsg.Count > 1 Then
-                    res = True
+                    erro = True
                     txtMsg = "Erros encontrados:" & vbCrLf
                     For i = 1 To valida.ListaMsg.Count
                         If Not valida.ListaMsg(i - 1).ToString.Contains("Signature") Then
@@ -288,12 +288,12 @@ Partial Public Class FormMain
                 Else
                     ' A lone Signature message is treated as a pass.
                     If Not valida.ListaMsg.Item(0).ToString.Contains("Signature") Then
-                        res = True
+                        erro = True
                         txtMsg = valida.ListaMsg(0).ToString
                     End If
                 End If
                 SchemaS = Nothing
-                If res Then
+                If erro Then
                     Return False
                 Else
                     txtMsg = "OK"
@@ -340,9 +340,9 @@ Partial Public Class FormMain
             valida.AtivaListaMsg = True
 
             If Not valida.ValidXml(doc, "http://www.portalfiscal.inf.br/cte", SchemaS) Then
-                Dim res As Boolean = False
+                Dim erro As Boolean = False
                 If valida.ListaMsg.Count > 1 Then
-                    res = True
+                    erro = True
                     txtMsg = "Erros encontrados:" & vbCrLf
                     For i = 1 To valida.ListaMsg.Count
                         If Not valida.ListaMsg(i - 1).ToString.Contains("Signature") Then
@@ -351,12 +351,12 @@ Partial Public Class FormMain
                     Next
                 Else
                     If Not valida.ListaMsg.Item(0).ToString.Contains("Signature") Then
-                        res = True
+                        erro = True
                         txtMsg = valida.ListaMsg(0).ToString
                     End If
                 End If
                 SchemaS = Nothing
-                If res Then
+                If erro Then
                     Return False
                 Else
                     txtMsg = "OK"

@@ -43,10 +43,10 @@ Partial Public Class FormMain
                 txtMsg = "retConsStatServCte = 'retConsStatServCte_v" & versaoArquivo & ".xsd' Arquivo de SCHEMA não encontrado"
                 Return False
             Else
-                Dim SELOXSD As String = DirSCHEMA & "\" & "retConsStatServCte_v" & versaoArquivo & ".xsd"
+                Dim arquivoSchema As String = DirSCHEMA & "\" & "retConsStatServCte_v" & versaoArquivo & ".xsd"
                 ' The namespace passed must match the schema's target namespace. This message is
                 ' validated against the CTe namespace.
-                If Not oValidador.ValidXmlDoc(doc, "http://www.portalfiscal.inf.br/cte", SELOXSD) Then
+                If Not oValidador.ValidXmlDoc(doc, "http://www.portalfiscal.inf.br/cte", arquivoSchema) Then
                     txtMsg = oValidador.Msg
                     Return False
                 End If
@@ -74,14 +74,14 @@ Partial Public Class FormMain
             Dim versaoArquivo As String = doc.DocumentElement.Attributes("versao").Value.Trim
             Dim oValidador As New ValidadorXmlSchema
 
-            ' Testando o arquivo de SELO XSD
+            ' Testando o arquivo de SCHEMA XSD
             If Not File.Exists(DirSCHEMA & "\" & "procNFe_v" & versaoArquivo & ".xsd") Then
                 txtMsg = "procNFe = 'procNFe_v" & versaoArquivo & ".xsd' Arquivo de SCHEMA não encontrado"
                 Return False
             Else
-                Dim SELOXSD As String = DirSCHEMA & "\" & "procNFe_v" & versaoArquivo & ".xsd"
+                Dim arquivoSchema As String = DirSCHEMA & "\" & "procNFe_v" & versaoArquivo & ".xsd"
                 ' procNFe is the only one of these messages validated against the NFe namespace.
-                If Not oValidador.ValidXmlDoc(doc, "http://www.portalfiscal.inf.br/nfe", SELOXSD) Then
+                If Not oValidador.ValidXmlDoc(doc, "http://www.portalfiscal.inf.br/nfe", arquivoSchema) Then
                     txtMsg = oValidador.Msg
                     Return False
                 End If
@@ -112,8 +112,8 @@ Partial Public Class FormMain
                 txtMsg = "procCTe = 'procCTe_v" & versaoArquivo & ".xsd' Arquivo de SCHEMA não encontrado"
                 Return False
             Else
-                Dim SELOXSD As String = DirSCHEMA & "\" & "procCTe_v" & versaoArquivo & ".xsd"
-                If Not oValidador.ValidXmlDoc(doc, "http://www.portalfiscal.inf.br/cte", SELOXSD) Then
+                Dim arquivoSchema As String = DirSCHEMA & "\" & "procCTe_v" & versaoArquivo & ".xsd"
+                If Not oValidador.ValidXmlDoc(doc, "http://www.portalfiscal.inf.br/cte", arquivoSchema) Then
                     txtMsg = oValidador.Msg
                     Return False
                 End If
@@ -183,7 +183,7 @@ Partial Public Class FormMain
     Private Sub Vizualiza()
         Dim item As ListViewItem
         Dim itemSaida As ListViewItem
-        Dim DespachoAR As DataTable
+        Dim TabelaVisualizados As DataTable
         Dim FormVizualiza As FormVizualiza
         Dim DR As DataRow
 
@@ -197,10 +197,10 @@ Partial Public Class FormMain
         End If
 
         ' Cria o Datatable para armazenar os arquivos visualizados
-        DespachoAR = New DataTable
+        TabelaVisualizados = New DataTable
         ' Records each file opened, with the list it came from, so the marks can be applied after
         ' the list updates below.
-        With DespachoAR
+        With TabelaVisualizados
             .Columns.Add("arquivo")
             .Columns.Add("local")
         End With
@@ -211,20 +211,20 @@ Partial Public Class FormMain
             FormVizualiza = New FormVizualiza(DirEntrada & "\" & item.Text)
             FormVizualiza.Show()
             ' Insere no DataTable
-            DR = DespachoAR.NewRow
+            DR = TabelaVisualizados.NewRow
             DR.Item("arquivo") = item.Text
             DR.Item("local") = "entrada"
-            DespachoAR.Rows.Add(DR)
+            TabelaVisualizados.Rows.Add(DR)
             txtLog.Text &= "Visualizando " & DirEntrada & "\" & item.Text & vbNewLine
         Next
         For Each itemSaida In ListViewDS.CheckedItems
             FormVizualiza = New FormVizualiza(DirSaida & "\" & itemSaida.Text)
             FormVizualiza.Show()
             ' Insere no DataTable
-            DR = DespachoAR.NewRow
+            DR = TabelaVisualizados.NewRow
             DR.Item("arquivo") = itemSaida.Text
             DR.Item("local") = "saida"
-            DespachoAR.Rows.Add(DR)
+            TabelaVisualizados.Rows.Add(DR)
             txtLog.Text &= "Visualizando " & DirSaida & "\" & itemSaida.Text & vbNewLine
         Next
 
@@ -235,7 +235,7 @@ Partial Public Class FormMain
             ' ATUALIZA O STATUS PARA VISUALIZADOS NO LISTVIEW DE entrada
             AtualizaLVEntrada(False)
             For Each item In ListViewDE.Items
-                For Each DR In DespachoAR.Rows
+                For Each DR In TabelaVisualizados.Rows
                     If DR.Item("arquivo").toUpper = item.Text.ToUpper() And DR.Item("local").toLower = "entrada" Then
                         ' CorOperacao starts empty, so the first viewing uses image 9 and switches
                         ' the colour to "vermelho". The next viewing uses 10, then 9 again, and so
@@ -253,7 +253,7 @@ Partial Public Class FormMain
         If Not DirSaida.Trim = "" Then
             AtualizaLVSaida(False)
             For Each item In ListViewDS.Items
-                For Each DR In DespachoAR.Rows
+                For Each DR In TabelaVisualizados.Rows
                     If DR.Item("arquivo").toUpper = item.Text.ToUpper() And DR.Item("local").toLower = "saida" Then
                         If CorOperacao = "vermelho" Then
                             item.ImageIndex = 10

@@ -143,7 +143,7 @@ Partial Public Class FormMain
                     End If
                 End If
 
-                Dim X As New ValidadorDSNFe()
+                Dim Validador As New ValidadorDSNFe()
                 Dim docto As XmlNode
                 If idTipoDoc = tpDocumento.NFe Then
                     ' In the standalone copy, the note is the document element, so Item(0) is
@@ -152,17 +152,17 @@ Partial Public Class FormMain
                 Else
                     docto = xml.GetElementsByTagName("CTe", "http://www.portalfiscal.inf.br/cte").Item(0)
                 End If
-                Dim temp As Boolean = erro
-                If X.VerificaAssinaturaDigital(docto, Nothing, True, Nothing) = False Then erro = True
+                Dim erroAnterior As Boolean = erro
+                If Validador.VerificaAssinaturaDigital(docto, Nothing, True, Nothing) = False Then erro = True
                 ' Erro "1" with MotivoRejeicao "202" is accepted only when ObrigaAssinatura is
                 ' False.
-                If (temp = False) And (ObrigaAssinatura = False) And (X.Erro = "1") And (X.MotivoRejeicao = "202") Then erro = False
-                If temp = True Then erro = True
+                If (erroAnterior = False) And (ObrigaAssinatura = False) And (Validador.Erro = "1") And (Validador.MotivoRejeicao = "202") Then erro = False
+                If erroAnterior = True Then erro = True
 
                 ' The certificate chain result is logged before the signature result for each
                 ' note.
-                txtLog.Text &= X.MsgCadeiaCert & vbNewLine
-                txtLog.Text &= X.Msg & vbNewLine
+                txtLog.Text &= Validador.MsgCadeiaCert & vbNewLine
+                txtLog.Text &= Validador.Msg & vbNewLine
             Next
 
         ElseIf doc.DocumentElement.Name = "retEnviNFe" Or doc.DocumentElement.Name = "retEnviCTe" Then
@@ -179,16 +179,16 @@ Partial Public Class FormMain
             txtLog.Text &= "SCHEMA: " & msgSchema & vbNewLine
             txtLog.Text &= "ASSINATURA XML: " & vbNewLine & vbNewLine
 
-            Dim X As New ValidadorDSNFe()
+            Dim Validador As New ValidadorDSNFe()
             ' Response messages are verified from the document element, not note by note.
-            Dim sigErro As Boolean = Not X.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing)
+            Dim sigErro As Boolean = Not Validador.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing)
             ' The signature result is kept apart in sigErro, so this waiver can clear only the
             ' signature failure and never a schema error already set.
-            If (ObrigaAssinatura = False) And (X.Erro = "1") And (X.MotivoRejeicao = "202") Then sigErro = False
+            If (ObrigaAssinatura = False) And (Validador.Erro = "1") And (Validador.MotivoRejeicao = "202") Then sigErro = False
             If sigErro Then erro = True
 
-            txtLog.Text &= X.MsgCadeiaCert & vbNewLine
-            txtLog.Text &= X.Msg & vbNewLine
+            txtLog.Text &= Validador.MsgCadeiaCert & vbNewLine
+            txtLog.Text &= Validador.Msg & vbNewLine
 
         ElseIf doc.DocumentElement.Name = "consReciNFe" Or doc.DocumentElement.Name = "consReciCTe" Then
 
@@ -204,14 +204,14 @@ Partial Public Class FormMain
             txtLog.Text &= "SCHEMA: " & msgSchema & vbNewLine
             txtLog.Text &= "ASSINATURA XML: " & vbNewLine & vbNewLine
 
-            Dim X As New ValidadorDSNFe()
-            Dim sigErro As Boolean = Not X.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing)
+            Dim Validador As New ValidadorDSNFe()
+            Dim sigErro As Boolean = Not Validador.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing)
             ' Same waiver as the response branch: only the signature outcome can be forgiven.
-            If (ObrigaAssinatura = False) And (X.Erro = "1") And (X.MotivoRejeicao = "202") Then sigErro = False
+            If (ObrigaAssinatura = False) And (Validador.Erro = "1") And (Validador.MotivoRejeicao = "202") Then sigErro = False
             If sigErro Then erro = True
 
-            txtLog.Text &= X.MsgCadeiaCert & vbNewLine
-            txtLog.Text &= X.Msg & vbNewLine
+            txtLog.Text &= Validador.MsgCadeiaCert & vbNewLine
+            txtLog.Text &= Validador.Msg & vbNewLine
 
         ElseIf doc.DocumentElement.Name = "retConsReciNFe" Or doc.DocumentElement.Name = "retConsReciCTe" Then
 
@@ -227,13 +227,13 @@ Partial Public Class FormMain
             txtLog.Text &= "SCHEMA: " & msgSchema & vbNewLine
             txtLog.Text &= "ASSINATURA XML: " & vbNewLine & vbNewLine
 
-            Dim X As New ValidadorDSNFe()
-            Dim sigErro As Boolean = Not X.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing)
-            If (ObrigaAssinatura = False) And (X.Erro = "1") And (X.MotivoRejeicao = "202") Then sigErro = False
+            Dim Validador As New ValidadorDSNFe()
+            Dim sigErro As Boolean = Not Validador.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing)
+            If (ObrigaAssinatura = False) And (Validador.Erro = "1") And (Validador.MotivoRejeicao = "202") Then sigErro = False
             If sigErro Then erro = True
 
-            txtLog.Text &= X.MsgCadeiaCert & vbNewLine
-            txtLog.Text &= X.Msg & vbNewLine
+            txtLog.Text &= Validador.MsgCadeiaCert & vbNewLine
+            txtLog.Text &= Validador.Msg & vbNewLine
 
         ElseIf doc.DocumentElement.Name = "cancNFe" Or doc.DocumentElement.Name = "cancCTe" Then
 
@@ -249,13 +249,13 @@ Partial Public Class FormMain
             txtLog.Text &= "SCHEMA: " & msgSchema & vbNewLine
             txtLog.Text &= "ASSINATURA XML: " & vbNewLine & vbNewLine
 
-            Dim X As New ValidadorDSNFe()
-            Dim sigErro As Boolean = Not X.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing)
-            If (ObrigaAssinatura = False) And (X.Erro = "1") And (X.MotivoRejeicao = "202") Then sigErro = False
+            Dim Validador As New ValidadorDSNFe()
+            Dim sigErro As Boolean = Not Validador.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing)
+            If (ObrigaAssinatura = False) And (Validador.Erro = "1") And (Validador.MotivoRejeicao = "202") Then sigErro = False
             If sigErro Then erro = True
 
-            txtLog.Text &= X.MsgCadeiaCert & vbNewLine
-            txtLog.Text &= X.Msg & vbNewLine
+            txtLog.Text &= Validador.MsgCadeiaCert & vbNewLine
+            txtLog.Text &= Validador.Msg & vbNewLine
 
         ElseIf doc.DocumentElement.Name = "retCancNFe" Or doc.DocumentElement.Name = "retCancCTe" Then
 
@@ -271,13 +271,13 @@ Partial Public Class FormMain
             txtLog.Text &= "SCHEMA: " & msgSchema & vbNewLine
             txtLog.Text &= "ASSINATURA XML: " & vbNewLine & vbNewLine
 
-            Dim X As New ValidadorDSNFe()
-            Dim sigErro As Boolean = Not X.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing)
-            If (ObrigaAssinatura = False) And (X.Erro = "1") And (X.MotivoRejeicao = "202") Then sigErro = False
+            Dim Validador As New ValidadorDSNFe()
+            Dim sigErro As Boolean = Not Validador.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing)
+            If (ObrigaAssinatura = False) And (Validador.Erro = "1") And (Validador.MotivoRejeicao = "202") Then sigErro = False
             If sigErro Then erro = True
 
-            txtLog.Text &= X.MsgCadeiaCert & vbNewLine
-            txtLog.Text &= X.Msg & vbNewLine
+            txtLog.Text &= Validador.MsgCadeiaCert & vbNewLine
+            txtLog.Text &= Validador.Msg & vbNewLine
 
         ElseIf doc.DocumentElement.Name = "inutNFe" Or doc.DocumentElement.Name = "inutCTe" Then
 
@@ -293,13 +293,13 @@ Partial Public Class FormMain
             txtLog.Text &= "SCHEMA: " & msgSchema & vbNewLine
             txtLog.Text &= "ASSINATURA XML: " & vbNewLine & vbNewLine
 
-            Dim X As New ValidadorDSNFe()
-            Dim sigErro As Boolean = Not X.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing)
-            If (ObrigaAssinatura = False) And (X.Erro = "1") And (X.MotivoRejeicao = "202") Then sigErro = False
+            Dim Validador As New ValidadorDSNFe()
+            Dim sigErro As Boolean = Not Validador.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing)
+            If (ObrigaAssinatura = False) And (Validador.Erro = "1") And (Validador.MotivoRejeicao = "202") Then sigErro = False
             If sigErro Then erro = True
 
-            txtLog.Text &= X.MsgCadeiaCert & vbNewLine
-            txtLog.Text &= X.Msg & vbNewLine
+            txtLog.Text &= Validador.MsgCadeiaCert & vbNewLine
+            txtLog.Text &= Validador.Msg & vbNewLine
 
         ElseIf doc.DocumentElement.Name = "retInutNFe" Or doc.DocumentElement.Name = "retInutCTe" Then
 
@@ -315,13 +315,13 @@ Partial Public Class FormMain
             txtLog.Text &= "SCHEMA: " & msgSchema & vbNewLine
             txtLog.Text &= "ASSINATURA XML: " & vbNewLine & vbNewLine
 
-            Dim X As New ValidadorDSNFe()
-            Dim sigErro As Boolean = Not X.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing)
-            If (ObrigaAssinatura = False) And (X.Erro = "1") And (X.MotivoRejeicao = "202") Then sigErro = False
+            Dim Validador As New ValidadorDSNFe()
+            Dim sigErro As Boolean = Not Validador.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing)
+            If (ObrigaAssinatura = False) And (Validador.Erro = "1") And (Validador.MotivoRejeicao = "202") Then sigErro = False
             If sigErro Then erro = True
 
-            txtLog.Text &= X.MsgCadeiaCert & vbNewLine
-            txtLog.Text &= X.Msg & vbNewLine
+            txtLog.Text &= Validador.MsgCadeiaCert & vbNewLine
+            txtLog.Text &= Validador.Msg & vbNewLine
 
 
         ElseIf doc.DocumentElement.Name = "consSitNFe" Or doc.DocumentElement.Name = "consSitCTe" Then
@@ -338,13 +338,13 @@ Partial Public Class FormMain
             txtLog.Text &= "SCHEMA: " & msgSchema & vbNewLine
             txtLog.Text &= "ASSINATURA XML: " & vbNewLine & vbNewLine
 
-            Dim X As New ValidadorDSNFe()
-            Dim sigErro As Boolean = Not X.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing)
-            If (ObrigaAssinatura = False) And (X.Erro = "1") And (X.MotivoRejeicao = "202") Then sigErro = False
+            Dim Validador As New ValidadorDSNFe()
+            Dim sigErro As Boolean = Not Validador.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing)
+            If (ObrigaAssinatura = False) And (Validador.Erro = "1") And (Validador.MotivoRejeicao = "202") Then sigErro = False
             If sigErro Then erro = True
 
-            txtLog.Text &= X.MsgCadeiaCert & vbNewLine
-            txtLog.Text &= X.Msg & vbNewLine
+            txtLog.Text &= Validador.MsgCadeiaCert & vbNewLine
+            txtLog.Text &= Validador.Msg & vbNewLine
 
         ElseIf doc.DocumentElement.Name = "retConsSitNFe" Or doc.DocumentElement.Name = "retConsSitCTe" Then
 
@@ -360,14 +360,14 @@ Partial Public Class FormMain
             txtLog.Text &= "SCHEMA: " & msgSchema & vbNewLine
             txtLog.Text &= "ASSINATURA XML: " & vbNewLine & vbNewLine
 
-            Dim X As New ValidadorDSNFe()
+            Dim Validador As New ValidadorDSNFe()
             ' Unlike the message types above, this branch has no 202 waiver, so any failed
             ' signature check marks the message as in error even when ObrigaAssinatura is
             ' False.
-            If Not X.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing) Then erro = True
+            If Not Validador.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing) Then erro = True
 
-            txtLog.Text &= X.MsgCadeiaCert & vbNewLine
-            txtLog.Text &= X.Msg & vbNewLine
+            txtLog.Text &= Validador.MsgCadeiaCert & vbNewLine
+            txtLog.Text &= Validador.Msg & vbNewLine
 
 
         ElseIf doc.DocumentElement.Name = "consStatServ" Or doc.DocumentElement.Name = "consStatServCte" Then
@@ -384,12 +384,12 @@ Partial Public Class FormMain
             txtLog.Text &= "SCHEMA: " & msgSchema & vbNewLine
             txtLog.Text &= "ASSINATURA XML: " & vbNewLine & vbNewLine
 
-            Dim X As New ValidadorDSNFe()
+            Dim Validador As New ValidadorDSNFe()
             ' No 202 waiver here either; a failed signature check always counts as an error.
-            If Not X.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing) Then erro = True
+            If Not Validador.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing) Then erro = True
 
-            txtLog.Text &= X.MsgCadeiaCert & vbNewLine
-            txtLog.Text &= X.Msg & vbNewLine
+            txtLog.Text &= Validador.MsgCadeiaCert & vbNewLine
+            txtLog.Text &= Validador.Msg & vbNewLine
 
         ElseIf doc.DocumentElement.Name = "retConsStatServ" Or doc.DocumentElement.Name = "retConsStatServCte" Then
 
@@ -405,39 +405,39 @@ Partial Public Class FormMain
             txtLog.Text &= "SCHEMA: " & msgSchema & vbNewLine
             txtLog.Text &= "ASSINATURA XML: " & vbNewLine & vbNewLine
 
-            Dim X As New ValidadorDSNFe()
+            Dim Validador As New ValidadorDSNFe()
             ' No 202 waiver; any signature failure counts.
-            If Not X.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing) Then erro = True
+            If Not Validador.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing) Then erro = True
 
-            txtLog.Text &= X.MsgCadeiaCert & vbNewLine
-            txtLog.Text &= X.Msg & vbNewLine
+            txtLog.Text &= Validador.MsgCadeiaCert & vbNewLine
+            txtLog.Text &= Validador.Msg & vbNewLine
 
         ElseIf doc.DocumentElement.Name = "nfeProc" Or doc.DocumentElement.Name = "cteProc" Then
 
             Dim msgSchema As String = ""
-            Dim nFat As String = ""
+            Dim nomeNota As String = ""
             ' Defaults to the NF-e namespace, which the CT-e branch replaces. The name and the
             ' namespace must match the message family, or no notes are found.
-            Dim nsFat As String = "http://www.portalfiscal.inf.br/nfe"
+            Dim nsNota As String = "http://www.portalfiscal.inf.br/nfe"
             If idTipoDoc = tpDocumento.NFe Then
-                nFat = "NFe"
+                nomeNota = "NFe"
                 txtLog.Text &= "TIPO DE MENSAGEM: Distribuição da NF-e processada" & vbNewLine
                 If Not ValidaSCHEMAprocNFe(doc, ObrigaAssinatura, msgSchema) Then erro = True
             Else
-                nFat = "CTe"
-                nsFat = "http://www.portalfiscal.inf.br/cte"
+                nomeNota = "CTe"
+                nsNota = "http://www.portalfiscal.inf.br/cte"
                 txtLog.Text &= "TIPO DE MENSAGEM: Distribuição da CT-e processada" & vbNewLine
                 If Not ValidaSCHEMAprocCTe(doc, ObrigaAssinatura, msgSchema) Then erro = True
             End If
 
             txtLog.Text &= "SCHEMA: " & msgSchema & vbNewLine
 
-            Dim notas As XmlNodeList = doc.GetElementsByTagName(nFat.ToString(), nsFat)    'pode existir mais de uma
+            Dim notas As XmlNodeList = doc.GetElementsByTagName(nomeNota.ToString(), nsNota)    'pode existir mais de uma
 
             ' A processed-distribution message with no notes counts as an error. The jump
             ' skips the signature loop entirely.
             If notas.Count = 0 Then
-                txtLog.Text &= "SCHEMA: Não encontrou nenhum elemento com nome '" & nFat.ToString() & "'" & vbNewLine
+                txtLog.Text &= "SCHEMA: Não encontrou nenhum elemento com nome '" & nomeNota.ToString() & "'" & vbNewLine
                 erro = True
                 GoTo saida
             End If
@@ -449,16 +449,16 @@ Partial Public Class FormMain
                 Dim strDummy As String = no.OuterXml
                 xml.LoadXml(strDummy)
 
-                Dim X As New ValidadorDSNFe()
-                Dim docto As XmlNode = xml.GetElementsByTagName(nFat.ToString(), nsFat).Item(0)
-                If X.VerificaAssinaturaDigital(docto, Nothing, True, Nothing) = False Then
+                Dim Validador As New ValidadorDSNFe()
+                Dim docto As XmlNode = xml.GetElementsByTagName(nomeNota.ToString(), nsNota).Item(0)
+                If Validador.VerificaAssinaturaDigital(docto, Nothing, True, Nothing) = False Then
                     ' Same waiver as for batches. Because the test is inverted, it never
                     ' clears an error set by the schema or by an earlier note.
-                    If Not ((ObrigaAssinatura = False) And (X.Erro = "1") And (X.MotivoRejeicao = "202")) Then erro = True
+                    If Not ((ObrigaAssinatura = False) And (Validador.Erro = "1") And (Validador.MotivoRejeicao = "202")) Then erro = True
                 End If
                 ' This branch logs only the signature message, without the certificate chain
                 ' text.
-                txtLog.Text &= "ASSINATURA XML: " & X.Msg & vbNewLine
+                txtLog.Text &= "ASSINATURA XML: " & Validador.Msg & vbNewLine
             Next
 
         Else
@@ -469,11 +469,11 @@ Partial Public Class FormMain
             txtLog.Text &= "SCHEMA: DESCONHECIDO" & vbNewLine
             txtLog.Text &= "ASSINATURA XML: " & vbNewLine & vbNewLine
 
-            Dim X As New ValidadorDSNFe()
-            If Not X.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing) Then erro = True
+            Dim Validador As New ValidadorDSNFe()
+            If Not Validador.VerificaAssinaturaDigital(doc.DocumentElement, Nothing, True, Nothing) Then erro = True
 
-            txtLog.Text &= X.MsgCadeiaCert & vbNewLine
-            txtLog.Text &= X.Msg & vbNewLine
+            txtLog.Text &= Validador.MsgCadeiaCert & vbNewLine
+            txtLog.Text &= Validador.Msg & vbNewLine
 
         End If
 ' Reached by falling through from every branch, or by the jump when a distribution message holds

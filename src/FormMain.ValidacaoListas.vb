@@ -290,10 +290,10 @@ Partial Public Class FormMain
 
         For Each fi As FileInfo In lista
 
-            Dim f As ListViewItem = New ListViewItem
-            f.Text = fi.Name
-            f.ImageIndex = 6
-            f.Checked = False
+            Dim item As ListViewItem = New ListViewItem
+            item.Text = fi.Name
+            item.ImageIndex = 6
+            item.Checked = False
 
             ' Only the root element name is read here, so whitespace handling does not affect the
             ' result.
@@ -359,14 +359,14 @@ Partial Public Class FormMain
                 TpArquivo = "Erro no arquivo xml. " & ex.Message
             End Try
 
-            f.SubItems.Add(TpArquivo)
+            item.SubItems.Add(TpArquivo)
             ' In VB, / is floating-point division. Decimal.Round then rounds half to even, so 1536
             ' bytes shows "2 Kb", 2560 bytes also shows "2 Kb", and any file of 512 bytes or less
             ' shows "0 Kb".
             Tamanho = New Decimal(fi.Length / 1024)
-            f.SubItems.Add(Decimal.Round(Tamanho).ToString() & " Kb")
+            item.SubItems.Add(Decimal.Round(Tamanho).ToString() & " Kb")
 
-            Me.ListViewDE.Items.Add(f)
+            Me.ListViewDE.Items.Add(item)
 
             ' DoEvents lets the form repaint during a long listing. It also lets other UI events,
             ' such as button clicks, run in the middle of this loop.
@@ -425,10 +425,10 @@ Partial Public Class FormMain
 
         For Each fi As FileInfo In lista
 
-            Dim f As ListViewItem = New ListViewItem
-            f.Text = fi.Name
-            f.ImageIndex = 6
-            f.Checked = False
+            Dim item As ListViewItem = New ListViewItem
+            item.Text = fi.Name
+            item.ImageIndex = 6
+            item.Checked = False
 
             Dim doc As XmlDocument = New XmlDocument()
             doc.PreserveWhitespace = True
@@ -490,11 +490,11 @@ Partial Public Class FormMain
                 TpArquivo = "Erro no arquivo xml. " & ex.Message
             End Try
 
-            f.SubItems.Add(TpArquivo)
+            item.SubItems.Add(TpArquivo)
             Tamanho = New Decimal(fi.Length / 1024)
-            f.SubItems.Add(Decimal.Round(Tamanho).ToString() & " Kb")
+            item.SubItems.Add(Decimal.Round(Tamanho).ToString() & " Kb")
 
-            Me.ListViewDS.Items.Add(f)
+            Me.ListViewDS.Items.Add(item)
 
             Application.DoEvents()
 

@@ -131,10 +131,10 @@ Public Class ValidadorDSNFe
         End If
 
         Try
-            Dim signedxml1 As New SignedXml(ElementoNFe)
+            Dim signedXml As New SignedXml(ElementoNFe)
             ' Only the first Signature element is loaded and checked; any further ones are
             ' ignored.
-            signedxml1.LoadXml(CType(signature(0), XmlElement))
+            signedXml.LoadXml(CType(signature(0), XmlElement))
             Dim sCertX509 As XmlNodeList
             '1 - O certificado tem que estar no elemento "X509Certificate"    
             sCertX509 = (CType(signature(0), XmlElement)).GetElementsByTagName("X509Certificate", "http://www.w3.org/2000/09/xmldsig#")
@@ -367,7 +367,7 @@ Public Class ValidadorDSNFe
             Try
                 ' With True only the signature value is verified against the key. The certificate
                 ' itself was validated above or on an earlier call.
-                If signedxml1.CheckSignature(cert, True) Then
+                If signedXml.CheckSignature(cert, True) Then
                     iErro = 0
                     iMotivoRejeicao = 0
                     bNFEValida = True
