@@ -173,8 +173,7 @@ Partial Public Class FormMain
 
         txtLog.Text = "OPERAÇÃO: Seleção do Diretório de Entrada." & vbCrLf
 
-        Dim result As DialogResult = FolderBrowser.ShowDialog()
-        If result = DialogResult.OK Then
+        If FolderBrowser.ShowDialog() = DialogResult.OK Then
             DirEntrada = FolderBrowser.SelectedPath
             LblDEtxt.Text = DirEntrada
             txtLog.Text = txtLog.Text & "Diretório Selecionado:" & DirEntrada & vbCrLf
@@ -194,8 +193,7 @@ Partial Public Class FormMain
 
         txtLog.Text = "OPERAÇÃO: Seleção do Diretório de Saída." & vbCrLf
 
-        Dim result As DialogResult = FolderBrowser.ShowDialog()
-        If result = DialogResult.OK Then
+        If FolderBrowser.ShowDialog() = DialogResult.OK Then
             DirSaida = FolderBrowser.SelectedPath
             LblDSTxt.Text = DirSaida
             txtLog.Text = txtLog.Text & "Diretório Selecionado:" & DirSaida & vbCrLf
@@ -214,8 +212,7 @@ Partial Public Class FormMain
 
         txtLog.Text = "OPERAÇÃO: Seleção do Diretório de SCHEMAS." & vbCrLf
 
-        Dim result As DialogResult = FolderBrowser.ShowDialog()
-        If result = DialogResult.OK Then
+        If FolderBrowser.ShowDialog() = DialogResult.OK Then
             DirSCHEMA = FolderBrowser.SelectedPath
             LblSchemaTxt.Text = DirSCHEMA
             txtLog.Text = txtLog.Text & "Diretório Selecionado:" & DirSCHEMA & vbCrLf
@@ -406,15 +403,13 @@ Partial Public Class FormMain
         reference.Uri = StrReferencia
 
         ' Add an enveloped transformation to the reference.
-        Dim env As XmlDsigEnvelopedSignatureTransform = New XmlDsigEnvelopedSignatureTransform
         ' The enveloped transform leaves the Signature element out of the digest. Without it,
         ' adding the signature inside the signed content would break verification.
-        reference.AddTransform(env)
+        reference.AddTransform(New XmlDsigEnvelopedSignatureTransform)
 
-        Dim c14 As XmlDsigC14NTransform = New XmlDsigC14NTransform()
         ' Canonicalization runs after the enveloped transform, so the digest does not depend on
         ' formatting differences in the XML.
-        reference.AddTransform(c14)
+        reference.AddTransform(New XmlDsigC14NTransform())
 
         ' Add the reference to the SignedXml object.
         signedXml.SigningKey = Certificado.PrivateKey
@@ -424,8 +419,7 @@ Partial Public Class FormMain
         Dim keyInfo As KeyInfo = New KeyInfo
         ' Only this certificate is embedded, so a verifier can check the signature against the
         ' public key without a separate lookup.
-        Dim key As KeyInfoX509Data = New KeyInfoX509Data(Certificado)
-        keyInfo.AddClause(key)
+        keyInfo.AddClause(New KeyInfoX509Data(Certificado))
         signedXml.KeyInfo = keyInfo
 
         ' Computa a assinatura

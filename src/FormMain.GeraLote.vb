@@ -51,9 +51,8 @@ Partial Public Class FormMain
             Return
         End If
         ' Cancelling the type dialog exits before any file is read.
-        Dim CURecupera As DialogResult = FormTipoLote.ShowDialog()
         Dim TIPODOCUMENTOS As tpDocumento
-        If CURecupera = Windows.Forms.DialogResult.OK Then
+        If FormTipoLote.ShowDialog() = Windows.Forms.DialogResult.OK Then
             'Com qual versão exigir que seja validade?
             If FormTipoLote.rbNFE.Checked Then
                 TIPODOCUMENTOS = tpDocumento.NFe
@@ -66,7 +65,6 @@ Partial Public Class FormMain
         End If
         ' VERSAOCONFIRMADA stays empty until the first valid document sets it. After that,
         ' every later document in either list must carry exactly the same versao string.
-        Dim VERCHECK As Boolean = False
         Dim VERSAOCONFIRMADA As String = ""
         Dim iCheckDS As ListViewItem = Nothing
         Try

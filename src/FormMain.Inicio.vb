@@ -58,8 +58,8 @@ Partial Public Class FormMain
                     LblDEtxt.Text = DirEntrada
                 End If
             End If
-            If Not Reg.GetValue("DirSaida").ToString.Trim = "" And IO.Directory.Exists(CStr(Reg.GetValue("DirSaida").ToString.Trim)) Then
-                DirSaida = CStr(Reg.GetValue("DirSaida").ToString.Trim)
+            If Not Reg.GetValue("DirSaida").ToString.Trim = "" And IO.Directory.Exists(Reg.GetValue("DirSaida").ToString.Trim) Then
+                DirSaida = Reg.GetValue("DirSaida").ToString.Trim
                 LblDSTxt.Text = DirSaida
             Else
                 If Reg.GetValue("DirSaida").ToString.Trim = "" And IO.Directory.Exists(PathApp & "DFe Assinado") Then
@@ -67,8 +67,8 @@ Partial Public Class FormMain
                     LblDSTxt.Text = DirSaida
                 End If
             End If
-            If Not (Reg.GetValue("DirSCHEMA").ToString.Trim = "") And IO.Directory.Exists(CStr(Reg.GetValue("DirSCHEMA").ToString.Trim)) Then
-                DirSCHEMA = CStr(Reg.GetValue("DirSCHEMA").ToString.Trim)
+            If Not (Reg.GetValue("DirSCHEMA").ToString.Trim = "") And IO.Directory.Exists(Reg.GetValue("DirSCHEMA").ToString.Trim) Then
+                DirSCHEMA = Reg.GetValue("DirSCHEMA").ToString.Trim
                 LblSchemaTxt.Text = DirSCHEMA
             Else
                 If Reg.GetValue("DirSCHEMA").ToString.Trim = "" And IO.Directory.Exists(PathApp & "Schema") Then

@@ -241,7 +241,6 @@ Partial Public Class FormMain
         Dim ssAux As New XmlSchemaSet
         Dim ssFinal As New XmlSchemaSet
         Dim bAchei As Boolean
-        Dim incSig As XmlSchemaInclude
         Dim incAux As XmlSchemaInclude
         Dim xsdAux As Object
         Dim incElement As XmlSchemaInclude
@@ -300,8 +299,7 @@ Partial Public Class FormMain
                     ' In a batch the Signature reference sits in a complex type of an included
                     ' schema, so the includes are walked instead of the root's own items.
                     For Each oInclude In schemaRaiz.Includes
-                        incSig = oInclude
-                        For Each oItemElement In incSig.Schema.Items
+                        For Each oItemElement In oInclude.Schema.Items
                             If TypeOf (oItemElement) Is XmlSchemaComplexType Then
                                 ' oItemElement is Object, so Particle.Items is late bound and the
                                 ' complex type's particle must expose Items.

@@ -130,16 +130,15 @@ Partial Public Class FormMain
                 Dim xml As New XmlDocument()
                 xml.PreserveWhitespace = True
 
-                Dim strDummy As String = no.OuterXml
-                xml.LoadXml(strDummy)
+                xml.LoadXml(no.OuterXml)
 
                 cont += 1
 
                 If checaLote Then
                     If idTipoDoc = tpDocumento.NFe Then
-                        txtLog.Text &= "Validando NOTA #" & CStr(cont) & " do Lote NF-e: " & vbNewLine & vbNewLine
+                        txtLog.Text &= "Validando NOTA #" & cont & " do Lote NF-e: " & vbNewLine & vbNewLine
                     Else
-                        txtLog.Text &= "Validando CT #" & CStr(cont) & " do Lote CT-e: " & vbNewLine & vbNewLine
+                        txtLog.Text &= "Validando CT #" & cont & " do Lote CT-e: " & vbNewLine & vbNewLine
                     End If
                 End If
 
@@ -432,12 +431,12 @@ Partial Public Class FormMain
 
             txtLog.Text &= "SCHEMA: " & msgSchema & vbNewLine
 
-            Dim notas As XmlNodeList = doc.GetElementsByTagName(nomeNota.ToString(), nsNota)    'pode existir mais de uma
+            Dim notas As XmlNodeList = doc.GetElementsByTagName(nomeNota, nsNota)    'pode existir mais de uma
 
             ' A processed-distribution message with no notes counts as an error. The jump
             ' skips the signature loop entirely.
             If notas.Count = 0 Then
-                txtLog.Text &= "SCHEMA: Não encontrou nenhum elemento com nome '" & nomeNota.ToString() & "'" & vbNewLine
+                txtLog.Text &= "SCHEMA: Não encontrou nenhum elemento com nome '" & nomeNota & "'" & vbNewLine
                 erro = True
                 GoTo saida
             End If
@@ -446,11 +445,10 @@ Partial Public Class FormMain
                 Dim xml As New XmlDocument()
                 xml.PreserveWhitespace = True
 
-                Dim strDummy As String = no.OuterXml
-                xml.LoadXml(strDummy)
+                xml.LoadXml(no.OuterXml)
 
                 Dim Validador As New ValidadorDSNFe()
-                Dim docto As XmlNode = xml.GetElementsByTagName(nomeNota.ToString(), nsNota).Item(0)
+                Dim docto As XmlNode = xml.GetElementsByTagName(nomeNota, nsNota).Item(0)
                 If Validador.VerificaAssinaturaDigital(docto, Nothing, True, Nothing) = False Then
                     ' Same waiver as for batches. Because the test is inverted, it never
                     ' clears an error set by the schema or by an earlier note.

@@ -91,9 +91,7 @@ Partial Public Class FormMain
                 Me.txtLog.Text = Me.txtLog.Text + "Erro inesperado: " + ex.Message & vbCrLf
             End Try
 
-            Dim DataFinal As Date = Date.Now
-            Dim Tempo As TimeSpan
-            Tempo = DataFinal.Subtract(DataInicial)
+            Dim Tempo As TimeSpan = Date.Now.Subtract(DataInicial)
             ' Duration gives the absolute value, so a wall-clock change during the run cannot
             ' produce a negative time.
             Me.txtLog.Text = Me.txtLog.Text + vbCrLf + "Tempo de duração do processo: " + Tempo.Duration.ToString() + vbCrLf & vbCrLf
@@ -145,9 +143,7 @@ Partial Public Class FormMain
                 Me.txtLog.Text = Me.txtLog.Text + "Erro inesperado: " + ex.Message & vbCrLf
             End Try
 
-            Dim DataFinal As Date = Date.Now
-            Dim Tempo As TimeSpan
-            Tempo = DataFinal.Subtract(DataInicial)
+            Dim Tempo As TimeSpan = Date.Now.Subtract(DataInicial)
             Me.txtLog.Text = Me.txtLog.Text + vbCrLf + "Tempo de duração do processo: " + Tempo.Duration.ToString() + vbCrLf & vbCrLf
 
             'Grava as informações na Tabela
@@ -299,9 +295,6 @@ Partial Public Class FormMain
             ' result.
             Dim doc As XmlDocument = New XmlDocument()
             Dim TpArquivo As String = ""
-            Dim TpArquivoDetalhe As String = ""
-            Dim TpObs As String = ""
-            Dim Tamanho As Decimal
 
             ' An exception from loading is shown in the type column instead of stopping the
             ' listing. The root match uses the qualified Name and is case-sensitive, so a root
@@ -363,8 +356,7 @@ Partial Public Class FormMain
             ' In VB, / is floating-point division. Decimal.Round then rounds half to even, so 1536
             ' bytes shows "2 Kb", 2560 bytes also shows "2 Kb", and any file of 512 bytes or less
             ' shows "0 Kb".
-            Tamanho = New Decimal(fi.Length / 1024)
-            item.SubItems.Add(Decimal.Round(Tamanho).ToString() & " Kb")
+            item.SubItems.Add(Decimal.Round(New Decimal(fi.Length / 1024)).ToString() & " Kb")
 
             Me.ListViewDE.Items.Add(item)
 
@@ -373,8 +365,7 @@ Partial Public Class FormMain
             Application.DoEvents()
 
             ContaArquivos = ContaArquivos + 1
-            Dim msg As String = " Arquivo (" & ContaArquivos & ") : " + fi.Name + " - Tipo de Arquivo: " + TpArquivo + TpObs + vbCrLf
-            Log = Log + msg
+            Log = Log + " Arquivo (" & ContaArquivos & ") : " + fi.Name + " - Tipo de Arquivo: " + TpArquivo + vbCrLf
 
         Next
 
@@ -434,8 +425,6 @@ Partial Public Class FormMain
             doc.PreserveWhitespace = True
 
             Dim TpArquivo As String = ""
-            Dim TpObs As String = ""
-            Dim Tamanho As Decimal
 
             Try
                 'Carrega o arquivo XML
@@ -491,16 +480,14 @@ Partial Public Class FormMain
             End Try
 
             item.SubItems.Add(TpArquivo)
-            Tamanho = New Decimal(fi.Length / 1024)
-            item.SubItems.Add(Decimal.Round(Tamanho).ToString() & " Kb")
+            item.SubItems.Add(Decimal.Round(New Decimal(fi.Length / 1024)).ToString() & " Kb")
 
             Me.ListViewDS.Items.Add(item)
 
             Application.DoEvents()
 
             ContaArquivos = ContaArquivos + 1
-            Dim msg As String = " Arquivo (" & ContaArquivos & ") : " + fi.Name + " - Tipo de Arquivo: " + TpArquivo + TpObs + vbCrLf
-            Log = Log + msg
+            Log = Log + " Arquivo (" & ContaArquivos & ") : " + fi.Name + " - Tipo de Arquivo: " + TpArquivo + vbCrLf
 
         Next
 

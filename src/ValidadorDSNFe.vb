@@ -62,7 +62,7 @@ Public Class ValidadorDSNFe
     '   ------------------------------------------------------------------
     ReadOnly Property ExtCnpj() As String
         Get
-            Return sExtCnpj.ToString()
+            Return sExtCnpj
         End Get
     End Property
 
@@ -190,14 +190,9 @@ Public Class ValidadorDSNFe
             End If
 
             Dim cert As X509Certificate2
-            Dim certdata As Byte()
-            certdata = Nothing
-            Dim templateData As String
-            templateData = sCertX509(0).InnerXml
             ' Bad base64 in X509Certificate raises FormatException, which lands in the general
             ' catch (11/297).
-            certdata = Convert.FromBase64String(templateData)
-            cert = New X509Certificate2(certdata)
+            cert = New X509Certificate2(Convert.FromBase64String(sCertX509(0).InnerXml))
             ' When the embedded certificate equals the one the caller passes in, the version,
             ' date, key usage, CRL and chain checks are skipped. Only the CNPJ is read again, and
             ' the XML signature is still checked below.
@@ -402,14 +397,12 @@ Public Class ValidadorDSNFe
         Dim objChain As X509Chain
         Dim objChainElmt As X509ChainElement
         Dim iCert As Integer
-        Dim ts As TimeSpan
 
         Try
             objChain = New X509Chain
             ' Online CRL/OCSP retrieval can take up to this 30-second timeout for each fetch.
             objChain.ChainPolicy.RevocationMode = X509RevocationMode.Online
-            ts = TimeSpan.FromSeconds(30)
-            objChain.ChainPolicy.UrlRetrievalTimeout = ts
+            objChain.ChainPolicy.UrlRetrievalTimeout = TimeSpan.FromSeconds(30)
             ' The Boolean result of Build is not used; failures are read from ChainStatus instead.
             objChain.Build(x509cert)
             sMsgCadeiaCert.Append("VALIDAÇÃO DA CADEIA DE CERTIFICAÇÃO: " + vbNewLine)

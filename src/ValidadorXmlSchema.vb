@@ -68,7 +68,6 @@ Public Class ValidadorXmlSchema
 
     Public Function ValidXmlDoc(ByVal xml As XmlDocument, ByVal schemaNamespace As String, ByVal schemaUri As String) As Boolean
 
-        Dim strXml As String
         Dim reader As System.IO.StringReader
         Dim objWriter As System.IO.StringWriter
         Dim xmlTW As XmlTextWriter
@@ -82,8 +81,7 @@ Public Class ValidadorXmlSchema
             ' through a reader.
             xml.WriteTo(xmlTW)
 
-            strXml = objWriter.ToString()
-            reader = New System.IO.StringReader(strXml)
+            reader = New System.IO.StringReader(objWriter.ToString())
             Return ValidXmlReader(reader, schemaNamespace, schemaUri)
 
         Catch ex As Exception
