@@ -227,8 +227,8 @@ Partial Public Class FormMain
     Private Function AcertaSchema(ByVal ns As String, ByVal caminhoSchema As String, ByVal iTipoDocumento As Integer) As XmlSchemaSet
 
         ' Builds a compiled set from the root schema at caminhoSchema and makes the xmldsig
-        ' Signature reference optional. iTipoDocumento picks the layout: 1 or 2 for one document,
-        ' 3 for a batch, 4 for a batch response. Any other value returns the set as loaded and
+        ' Signature reference optional. iTipoDocumento picks the layout: tpDocumento.NFe or CTe
+        ' for one document, 3 for a batch, 4 for a batch response. Any other value returns the set as loaded and
         ' compiled.
         Dim schemaRaiz As XmlSchema
         Dim oComplexType As XmlSchemaComplexType
@@ -254,7 +254,7 @@ Partial Public Class FormMain
         ssFinal.Compile()
 
         Select Case iTipoDocumento
-            Case 1, 2 'NFe | CTe
+            Case tpDocumento.NFe, tpDocumento.CTe
                 'Permitir elemento Signature no documento
                 bAchei = False
                 For Each schemaRaiz In ssFinal.Schemas
