@@ -228,8 +228,8 @@ Partial Public Class FormMain
 
         ' Builds a compiled set from the root schema at caminhoSchema and makes the xmldsig
         ' Signature reference optional. iTipoDocumento picks the layout: tpDocumento.NFe or CTe
-        ' for one document, 3 for a batch, 4 for a batch response. Any other value returns the set as loaded and
-        ' compiled.
+        ' for one document, 3 for a batch, 4 for a batch response. Any other value returns the
+        ' set as loaded and compiled.
         Dim schemaRaiz As XmlSchema
         Dim oComplexType As XmlSchemaComplexType
         Dim oSequence As XmlSchemaSequence
